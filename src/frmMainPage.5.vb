@@ -16,7 +16,7 @@ Partial Public Class frmMainPage
         '' append the new file historical information to end of xml file
 
         '----------------------
-        generic_functions.obreren_log(generic_functions.product_id & ", Add File History", "Routine Begin.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Add File History", "Routine Begin.")
 
         Try
             Dim xmlDoc As XmlDocument
@@ -73,7 +73,7 @@ Partial Public Class frmMainPage
 
 
         End Try
-        generic_functions.obreren_log(generic_functions.product_id & ", Add File History", "Routine End.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Add File History", "Routine End.")
 
 
     End Sub
@@ -84,7 +84,7 @@ Partial Public Class frmMainPage
     ''' </summary>
     Private Sub update_file_history(ByVal ofname, ByVal mfname, ByVal category, ByVal fsize, ByVal fdate, ByVal FSA_history_xml)
         '----------------------
-        generic_functions.obreren_log(generic_functions.product_id & ", Update File History", "Routine Begin.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Update File History", "Routine Begin.")
 
         Dim attriname As String
         Dim j As Integer
@@ -199,7 +199,7 @@ Partial Public Class frmMainPage
         FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
 
         Kill(Application.StartupPath & "\newhistory.xml")
-        generic_functions.obreren_log(generic_functions.product_id & ", Update File History", "Routine End.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Update File History", "Routine End.")
 
 
     End Sub
@@ -210,7 +210,7 @@ Partial Public Class frmMainPage
     ''' </summary>
     Private Sub delete_file_history(ByVal ofname, ByVal FSA_history_xml)
         '----------------------
-        generic_functions.obreren_log(generic_functions.product_id & ", Delete File History", "Routine Begin.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Delete File History", "Routine Begin.")
 
         Dim attr As String
         Dim j As Integer
@@ -308,7 +308,7 @@ Partial Public Class frmMainPage
         FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
 
         Kill(Application.StartupPath & "\newhistory.xml")
-        generic_functions.obreren_log(generic_functions.product_id & ", Delete File History", "Routine End.")
+        generic_functions.mdp_log(generic_functions.product_id & ", Delete File History", "Routine End.")
 
 
     End Sub

@@ -1,0 +1,115 @@
+Module generic_functions
+
+    '
+    '  Shared state of the main form's routines
+    '
+    Public product_id As String = ""
+    Public upload_file_server_name As String = ""
+    Public license_type As String = ""
+    Public license_expiration_date As Date
+    Public license_sw As String = ""
+
+    Public button_background_normal As Color = Color.Gainsboro
+    Public button_background_updated As Color = Color.Gold
+    Public panel_background_normal As Color = Color.WhiteSmoke
+    Public tab_body_background_normal As Color = Color.LightSteelBlue
+
+    ' One Random serves every query, so conditions made close together still differ.
+    Private query_random As New Random
+
+    ''' <summary>
+    ''' The log file beside the executable.
+    ''' </summary>
+    Private Function log_file_name() As String
+        Return Application.StartupPath & "\MDPFSClog.txt"
+    End Function
+
+    ''' <summary>
+    ''' Appends one dated line to the log file. A log that cannot be written is skipped.
+    ''' </summary>
+    Public Sub mdp_log(ByVal source As String, ByVal message As String)
+        Try
+            System.IO.File.AppendAllText(log_file_name(), Now() & ", " & source & ", " & message & vbCrLf)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the log under 1 MB: a larger log keeps only its newer half.
+    ''' </summary>
+    Public Sub trim_log_file()
+        Try
+            If FileLen(log_file_name()) > 1000000 Then
+                Dim lines() As String = System.IO.File.ReadAllLines(log_file_name())
+                System.IO.File.WriteAllLines(log_file_name(), lines.Skip(lines.Length \ 2).ToArray())
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Public Sub get_product_info(ByRef product As String, ByRef pass_phrase As String)
+        product = "FSC"
+        pass_phrase = RijndaelSimple.passPhrase
+    End Sub
+
+    ''' <summary>
+    ''' An always-true condition such as "4711 = 4711" that makes each statement's text unique.
+    ''' </summary>
+    Public Function random_and_for_query() As String
+        Dim number As Integer = query_random.Next(1, 99999)
+        Return number & " = " & number
+    End Function
+
+    ''' <summary>
+    ''' Doubles single quotes so the value stays one SQL string literal.
+    ''' </summary>
+    Public Sub sanitize_data(ByRef value As String, ByVal level As Integer)
+        value = Replace(value, "'", "''")
+    End Sub
+
+    Public Function validate_folder_selection(ByVal folder_path As String) As Boolean
+        Return System.IO.Directory.Exists(folder_path)
+    End Function
+
+    ''' <summary>
+    ''' Fills the Login tab's Site ID list with each Account/Site_ID of the config file, keeping the
+    ''' text typed in it.
+    ''' </summary>
+    Public Sub get_site_id_list(ByVal config_path As String)
+        Dim typed_site_id As String = frmMainPage.i_site_id.Text
+        frmMainPage.i_site_id.Items.Clear()
+        Try
+            Dim doc As New XmlDocument()
+            doc.Load(config_path)
+            For Each node As XmlNode In doc.SelectNodes("/Configuration/Account/Site_ID")
+                frmMainPage.i_site_id.Items.Add(node.InnerText)
+            Next
+        Catch ex As Exception
+            mdp_log(product_id & ", Get Site ID List", "ERROR:  " & ex.Message)
+        End Try
+        frmMainPage.i_site_id.Text = typed_site_id
+    End Sub
+
+    ''' <summary>
+    ''' Reads the saved Account of a site: its Site_Name and the decrypted User_ID and
+    ''' User_Password. Each is "" when the site has no saved account.
+    ''' </summary>
+    Public Sub get_user_id_and_password(ByVal site_id As String, ByRef site_name As String, ByRef user_id As String, ByRef password As String)
+        site_name = "" : user_id = "" : password = ""
+        Try
+            Dim doc As New XmlDocument()
+            doc.Load(Application.StartupPath & "\MDPFSCconfig.xml")
+            For Each account As XmlNode In doc.SelectNodes("/Configuration/Account")
+                If account.SelectSingleNode("Site_ID")?.InnerText = site_id Then
+                    site_name = account.SelectSingleNode("Site_Name")?.InnerText
+                    user_id = RijndaelSimple.Decrypt(account.SelectSingleNode("User_ID").InnerText, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
+                    password = RijndaelSimple.Decrypt(account.SelectSingleNode("User_Password").InnerText, RijndaelSimple.passPhrase, RijndaelSimple.saltValue, RijndaelSimple.hashAlgorithm, RijndaelSimple.passwordIterations, RijndaelSimple.initVector, RijndaelSimple.keySize)
+                    Exit For
+                End If
+            Next
+        Catch ex As Exception
+            mdp_log(product_id & ", Get User ID And Password", "ERROR:  " & ex.Message)
+        End Try
+    End Sub
+
+End Module

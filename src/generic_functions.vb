@@ -112,4 +112,52 @@ Module generic_functions
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Checks the licence of this computer and user for the account of the site [SID]. sw answers
+    ''' "OK" when this computer holds a licence, or takes a free one; "NOTLICENSED" when the account
+    ''' has no licences; "MAXCOUNT" when all of them are held elsewhere.
+    ''' </summary>
+    Public Sub get_license_info(ByRef type As String, ByRef expiration_date As Date, ByRef sw As String, ByVal instruction As String)
+        Dim account_id As String = ""
+        Dim license_count As Integer = 0
+        Dim licenses_held As Integer = 0
+        Dim license_held_here As Integer = 0
+
+        webdata_sql = "SELECT a.account_id, a.license_type, a.license_count, a.expiration_date, " &
+                      "(SELECT count(*) FROM mdp_license l WHERE l.account_id = a.account_id AND l.product_id = @product_id) as licenses_held, " &
+                      "(SELECT count(*) FROM mdp_license l WHERE l.account_id = a.account_id AND l.product_id = @product_id AND l.computer_id = @computer_id AND l.license_id = @license_id) as license_held_here " &
+                      "FROM mdp_account a INNER JOIN mdp_site s ON a.account_id = s.account_id WHERE s.site_id = @site_id"
+        webdata_parameters("product_id") = "FSC"
+        webdata_parameters("computer_id") = Environment.MachineName
+        webdata_parameters("license_id") = Environment.UserName
+        webdata_parameters("site_id") = Trim(frmMainPage.i_site_id.Text)
+        webdata.ShowDialog()
+
+        If webdata_rowcnt > 0 Then
+            account_id = webdata_fields(1, get_column_id("account_id"))
+            type = webdata_fields(1, get_column_id("license_type"))
+            expiration_date = webdata_fields(1, get_column_id("expiration_date"))
+            license_count = Val(webdata_fields(1, get_column_id("license_count")))
+            licenses_held = Val(webdata_fields(1, get_column_id("licenses_held")))
+            license_held_here = Val(webdata_fields(1, get_column_id("license_held_here")))
+        End If
+
+        If license_held_here > 0 Then
+            sw = "OK"
+        ElseIf license_count = 0 Then
+            sw = "NOTLICENSED"
+        ElseIf licenses_held >= license_count Then
+            sw = "MAXCOUNT"
+        Else
+            webdata_sql = "insert into mdp_license (account_id, computer_id, product_id, license_id) values (@account_id, @computer_id, @product_id, @license_id)"
+            webdata_parameters("account_id") = account_id
+            webdata_parameters("computer_id") = Environment.MachineName
+            webdata_parameters("product_id") = "FSC"
+            webdata_parameters("license_id") = Environment.UserName
+            webdata.ShowDialog()
+            sw = "OK"
+        End If
+        mdp_log(product_id & ", Get License Info", "License = " & sw & " (" & licenses_held & " of " & license_count & ")")
+    End Sub
+
 End Module

@@ -880,7 +880,7 @@ Partial Public Class frmMainPage
 
                                     For Each xml_sync_node In xml_sync_node_list
                                         ' Each child of History is one entry, read from its
-                                        ' Original_Name, MDP_Name and Category attributes. An
+                                        ' Original_Name, OBREREN_Name and Category attributes. An
                                         ' attribute missing from an entry keeps the previous
                                         ' entry's value.
                                         For f = 0 To xml_sync_node.ChildNodes.Count() - 1
@@ -890,7 +890,7 @@ Partial Public Class frmMainPage
                                                 If history_attribute_name = "Original_Name" Then
                                                     original_file_name = document_history_file_owner
                                                 End If
-                                                If history_attribute_name = "MDP_Name" Then
+                                                If history_attribute_name = "OBREREN_Name" Then
                                                     original_file = document_history_file_owner
                                                 End If
                                                 If history_attribute_name = "Category" Then

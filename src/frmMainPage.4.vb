@@ -364,7 +364,7 @@ exitloop:
                         namer = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Name.ToString
                         values = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Value.ToString
                         If namer = "Original_Name" Then sfname = values
-                        If namer = "MDP_Name" Then mfname = values
+                        If namer = "OBREREN_Name" Then mfname = values
                         If namer = "Category" Then fcategory = values
                         If namer = "Size" Then fsize = values
                         If namer = "Date" Then fdate = values
@@ -372,7 +372,7 @@ exitloop:
                         If namer = "Source" Then fsource = values
                     Next
                     Dim onlyfilename = System.IO.Path.GetFileName(srcfle)
-                    ' An entry matches when its MDP_Name equals the source file's name, or when
+                    ' An entry matches when its OBREREN_Name equals the source file's name, or when
                     ' Source & "\" & Original_Name equals the full path. For example, Source
                     ' "C:\in" with Original_Name "a.pdf" matches "C:\in\a.pdf". A match leaves
                     ' that entry's values in the ByRef outputs.

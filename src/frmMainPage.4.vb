@@ -189,7 +189,12 @@ exitloop:
         'Returns the username of the owner of the specified file.
         Dim fileAccess As System.Security.AccessControl.FileSecurity
         Dim User As String
-        fileAccess = System.IO.File.GetAccessControl(fileName)
+        Try
+            fileAccess = System.IO.File.GetAccessControl(fileName)
+        Catch ex As PlatformNotSupportedException
+            ' Mono on Linux has no access control lists; Mono.Unix (Mono.Posix) names the owner.
+            Return Activator.CreateInstance(Type.GetType("Mono.Unix.UnixFileInfo, Mono.Posix, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756"), fileName).OwnerUser.UserName
+        End Try
         User = fileAccess.GetOwner(GetType(System.Security.Principal.NTAccount)).Value
         User = User.Substring(InStr(User, "\"), Len(User) - InStr(User, "\"))
         Return User
@@ -374,9 +379,9 @@ exitloop:
                     Dim onlyfilename = System.IO.Path.GetFileName(srcfle)
                     ' An entry matches when its OBREREN_Name equals the source file's name, or when
                     ' Source & "\" & Original_Name equals the full path. For example, Source
-                    ' "C:\in" with Original_Name "a.pdf" matches "C:\in\a.pdf". A match leaves
-                    ' that entry's values in the ByRef outputs.
-                    If mfname = System.IO.Path.GetFileName(srcfle) Or fsource & "\" & sfname = srcfle Then
+                    ' "C:\in" with Original_Name "a.pdf" matches "C:\in\a.pdf", "/" and "\" counting
+                    ' as one separator. A match leaves that entry's values in the ByRef outputs.
+                    If mfname = System.IO.Path.GetFileName(srcfle) Or Replace(fsource & "\" & sfname, "/", "\") = Replace(srcfle, "/", "\") Then
                         Exit For
                     Else
                         ' Clearing on every mismatch means an entry's values never leak into the

@@ -197,7 +197,7 @@ Partial Public Class frmMainPage
                                             '
                                             sqltext = "delete epe_email_messages "
                                             sqltext += "where site_id = '[SID]' "
-                                            sqltext += "and subject = 'PriveLio.com - A New Category Pending Review/Approval' "
+                                            sqltext += "and subject like '%sample-portal.example - A New Category Pending Review/Approval' "
                                             sqltext += "and content like '%" + Replace(CStr(i_category_approval_list.Rows.Item(i).Cells(1).Value), "'", "''") + "%' "
                                             sqltext += "and processed = 'N'"
                                             sqltext = sqltext & "and " & generic_functions.random_and_for_query()

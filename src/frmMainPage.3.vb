@@ -373,8 +373,8 @@ Partial Public Class frmMainPage
                                         End If
 
                                         'FOR WORD DOCUMENTS BEING OPENED
-                                        If Len(response_mdp_client_upload_file_info.ToString) > 2 Then
-                                            If response_mdp_client_upload_file_info.ToString.Substring(0, 2) = "~$" Then
+                                        If Len(response_mdp_client_upload_file_info.Name) > 2 Then
+                                            If response_mdp_client_upload_file_info.Name.Substring(0, 2) = "~$" Then
                                                 file_excluded = -1
                                             End If
                                         End If

@@ -263,6 +263,7 @@ Partial Public Class frmMainPage
                 webdata_functions.webdata_sql = sqltext
                 webdata.ShowDialog()
                 mdp_log(product_id + ", Save Setup(a)", webdata_rowcnt)
+                Dim document_rows As Integer = webdata_rowcnt
                 Try
                     If webdata_rowcnt > 2 Then
                         Dim v_row_id As String = ""
@@ -283,7 +284,7 @@ Partial Public Class frmMainPage
 
                 End Try
 
-                Select Case webdata_rowcnt
+                Select Case document_rows
                     Case 0
                         mdp_log(product_id + ", Save Setup", "Document - Insert Folder = .")
                         sqltext = "insert into mdp_client_folder (site_id,  computer_id, security_id,folder,client_application,folder_type) "
@@ -385,6 +386,7 @@ Partial Public Class frmMainPage
                 webdata_functions.webdata_sql = sqltext
                 webdata.ShowDialog()
                 mdp_log(product_id + ", Save Setup(b)", webdata_rowcnt)
+                Dim profile_rows As Integer = webdata_rowcnt
                 Try
                     If webdata_rowcnt > 2 Then
                         Dim v_row_id As String = ""
@@ -405,7 +407,7 @@ Partial Public Class frmMainPage
 
                 End Try
 
-                Select Case webdata_rowcnt
+                Select Case profile_rows
                     Case 0
                         mdp_log(product_id + ", Save Setup", "Profile - Insert Folder = .")
                         sqltext = "insert into mdp_client_folder (site_id, folder_type,  computer_id, security_id, folder, client_application) "

@@ -7,6 +7,15 @@ Public Class ProcessTest
         Return doc.SelectNodes("/History/File")
     End Function
 
+    ''' <summary>Stages a new file of the upload folder, then the portal takes it from the watch folder; returns its staged name.</summary>
+    Private Function StageAndTake(ByVal watch_folder As String, ByVal upload_folder As String, ByVal name As String) As String
+        File.WriteAllText(Path.Combine(upload_folder, name), name)
+        CallForm("process_documents")
+        Dim staged As String = WatchFolderFiles(watch_folder)(0)
+        Array.ForEach(Directory.GetFiles(watch_folder), AddressOf File.Delete)
+        Return staged
+    End Function
+
     <Fact>
     Public Sub J5_process_stages_a_new_file_once_and_a_changed_one_again_under_its_first_name()
         Dim watch_folder As String = SignIn(READY_CATEGORY)
@@ -55,11 +64,7 @@ Public Class ProcessTest
         Dim watch_folder As String = SignIn(READY_CATEGORY)
         Dim delete_folder As String = Directory.CreateDirectory(Path.Combine(work_folder, "delete")).FullName
         Dim upload_folder As String = AddProfile("Reports", "Y", "", delete_folder)
-        File.WriteAllText(Path.Combine(upload_folder, "Old.txt"), "old")
-        CallForm("process_documents")
-        Dim staged As String = WatchFolderFiles(watch_folder)(0)
-        File.Delete(Path.Combine(watch_folder, staged))
-        File.Delete(Path.Combine(watch_folder, staged & ".xml"))
+        Dim staged As String = StageAndTake(watch_folder, upload_folder, "Old.txt")
         Sql("insert into mdp_document_meta (site_id, file_name, column_name, value) values (@p0, @p1, 'Owner', @p2)", SITE, staged, Environment.UserName)
 
         File.Move(Path.Combine(upload_folder, "Old.txt"), Path.Combine(delete_folder, "Old.txt"))
@@ -73,10 +78,7 @@ Public Class ProcessTest
     Public Sub Sync_inactivates_the_document_of_a_source_gone_from_the_upload_folder()
         Dim watch_folder As String = SignIn(READY_CATEGORY)
         Dim upload_folder As String = AddProfile("Reports", "Y")
-        File.WriteAllText(Path.Combine(upload_folder, "Gone.txt"), "gone")
-        CallForm("process_documents")
-        Dim staged As String = WatchFolderFiles(watch_folder)(0)
-        Array.ForEach(Directory.GetFiles(watch_folder), AddressOf File.Delete)
+        Dim staged As String = StageAndTake(watch_folder, upload_folder, "Gone.txt")
         Sql("insert into mdp_document (site_id, file_name, display, active) values (@p0, @p1, 'Y', 'Y')", SITE, staged)
 
         File.Delete(Path.Combine(upload_folder, "Gone.txt"))

@@ -111,12 +111,17 @@ Public MustInherit Class ProgramTest
     Protected Function SignIn(Optional ByVal approvals As String = "") As String
         Dim watch_folder As String = Directory.CreateDirectory(Path.Combine(work_folder, "watch")).FullName
         SaveAccount(approvals)
-        Sql("insert into mdp_client_folder (site_id, computer_id, security_id, folder, client_application, folder_type) values (@p0, @p1, @p2, @p3, 'FSC', 'DOCUMENT')",
-            SITE, Environment.MachineName, Environment.UserName, watch_folder)
+        AddClientFolder(watch_folder, "FSC", "DOCUMENT")
         EnterAccount()
         CallForm("read_configuration")
         Return watch_folder
     End Function
+
+    ' A portal mdp_client_folder row of SITE for this computer and user.
+    Protected Sub AddClientFolder(ByVal folder As String, ByVal client_application As String, ByVal folder_type As String)
+        Sql("insert into mdp_client_folder (site_id, computer_id, security_id, folder, client_application, folder_type) values (@p0, @p1, @p2, @p3, @p4, @p5)",
+            SITE, Environment.MachineName, Environment.UserName, folder, client_application, folder_type)
+    End Sub
 
     Protected Sub EnterAccount()
         Desktop.Run(Sub()
@@ -141,8 +146,7 @@ Public MustInherit Class ProgramTest
                           "<File_Type_Filter>" & file_type_filter & "</File_Type_Filter><Delete_Folder>" & delete_folder & "</Delete_Folder>" &
                           "<Security_ID>" & Environment.UserName & "</Security_ID></Profile></Profiles>")
         If profiles = "<Profiles>" Then
-            Sql("insert into mdp_client_folder (site_id, computer_id, security_id, folder, client_application, folder_type) values (@p0, @p1, @p2, @p3, 'FSCA', 'PROFILE')",
-                SITE, Environment.MachineName, Environment.UserName, admin_folder)
+            AddClientFolder(admin_folder, "FSCA", "PROFILE")
         End If
         Return upload_folder
     End Function

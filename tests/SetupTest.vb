@@ -11,8 +11,7 @@ Public Class SetupTest
         File.WriteAllText(Path.Combine(AddProfile("Reports", "Y"), "Plan.txt"), "plan")
         CallForm("process_documents")
         Dim waiting As String = WatchFolderFiles(old_watch_folder)(0)
-        Sql("insert into mdp_client_folder (site_id, computer_id, security_id, folder, client_application, folder_type) values (@p0, @p1, @p2, @p3, 'FSC', 'DOCUMENT')",
-            SITE, Environment.MachineName, Environment.UserName, old_watch_folder)
+        AddClientFolder(old_watch_folder, "FSC", "DOCUMENT")
         Dim new_watch_folder As String = Directory.CreateDirectory(Path.Combine(work_folder, "new-watch")).FullName
 
         Desktop.Run(Sub()

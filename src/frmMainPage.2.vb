@@ -98,7 +98,7 @@ Partial Public Class frmMainPage
          mdp_log("FSC, Application Load", "Batch Load = Yes")
          If cmd_security_code <> "" And cmd_site_id <> "" Then
             Dim password_sql As String = Replace(i_account_password.Text, "'", "''")
-            sql = "SELECT dbo.mdp_user_account.user_id, dbo.mdp_user_account.password,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND from dbo.mdp_account INNER JOIN "
+            sql = "SELECT dbo.mdp_user_account.user_id,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND from dbo.mdp_account INNER JOIN "
             sql = sql & "dbo.mdp_user_account ON dbo.mdp_account.account_owner = dbo.mdp_user_account.user_id INNER JOIN "
             sql = sql & "dbo.mdp_site ON dbo.mdp_account.account_id = dbo.mdp_site.account_id "
             sql = sql & "WHERE (dbo.mdp_site.site_id = '[SID]') "
@@ -115,7 +115,6 @@ Partial Public Class frmMainPage
                i_account_id.Text = webdata_fields(1, get_column_id("user_id"))
                cmd_user_id = i_account_id.Text
                mdp_log("FSC, Application Load", "Batch Userid = " & cmd_user_id)
-               i_account_password.Text = webdata_fields(1, get_column_id("password"))
                cmd_password = i_account_password.Text
             End If
 

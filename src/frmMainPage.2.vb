@@ -92,7 +92,7 @@ Partial Public Class frmMainPage
          Next
 
       Catch exception_err As Exception
-         Debug.Print(exception_err.ToString())
+         mdp_log("FSC, Application Load", "ERROR:  " & exception_err.Message)
       End Try
       If Command() <> "" Then
          mdp_log("FSC, Application Load", "Batch Load = Yes")

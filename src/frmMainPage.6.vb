@@ -75,6 +75,8 @@ Partial Public Class frmMainPage
 
                     For Each configrec In commentlist
                         j = -1
+                        Array.Clear(category_array, category_array.GetLowerBound(0), category_array.Length)
+                        original_upload_folder = ""
                         If configrec.NodeType = XmlNodeType.XmlDeclaration Then
                             '
                             'Do not process the first config entry.

@@ -7,7 +7,10 @@ Public Class SetupTest
 
     <Fact>
     Public Sub J8_save_setup_rewrites_the_config_keeps_one_row_each_and_restamps_waiting_files()
-        Dim old_watch_folder As String = SignIn(READY_CATEGORY)
+        Dim old_watch_folder As String = SignIn(READY_CATEGORY & "<Approval Category=""Contracts"" Required=""No"" Email_Address="""" Pending_Review=""No"" />")
+        ' Another site's account, saved after this one, with fewer categories.
+        Dim config_file As String = Path.Combine(program_folder, "MDPFSCconfig.xml")
+        File.WriteAllText(config_file, File.ReadAllText(config_file).Replace("</Configuration>", "<Account><Site_ID>555</Site_ID>" & READY_CATEGORY & "</Account></Configuration>"))
         File.WriteAllText(Path.Combine(AddProfile("Reports", "Y"), "Plan.txt"), "plan")
         CallForm("process_documents")
         Dim waiting As String = WatchFolderFiles(old_watch_folder)(0)
@@ -24,7 +27,8 @@ Public Class SetupTest
         Raise(Function(f) f.b_setup_update_changed, "OnClick")
 
         Dim config As New Xml.XmlDocument()
-        config.Load(Path.Combine(program_folder, "MDPFSCconfig.xml"))
+        config.Load(config_file)
+        Assert.Equal(1, config.SelectNodes("/Configuration/Account[Site_ID='555']/Approval").Count)
         Dim approval As Xml.XmlNode = config.SelectSingleNode("/Configuration/Account[Site_ID='" & SITE & "']/Approval[@Category='Reports']")
         Assert.Equal("Yes", approval.Attributes("Required").Value)
         Assert.Equal("approver@sample-site.example", approval.Attributes("Email_Address").Value)

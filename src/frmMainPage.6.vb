@@ -76,6 +76,7 @@ Partial Public Class frmMainPage
                     For Each configrec In commentlist
                         j = -1
                         Array.Clear(category_array, category_array.GetLowerBound(0), category_array.Length)
+                        approval_required = ""
                         original_upload_folder = ""
                         If configrec.NodeType = XmlNodeType.XmlDeclaration Then
                             '
@@ -100,6 +101,9 @@ Partial Public Class frmMainPage
                                 End If
                                 If configrec.ChildNodes.Item(i).Name.ToString = "Upload_Folder" Then
                                     original_upload_folder = configrec.ChildNodes.Item(i).InnerText
+                                End If
+                                If configrec.ChildNodes.Item(i).Name.ToString = "Enable_Category_Approval" Then
+                                    approval_required = configrec.ChildNodes.Item(i).InnerText
                                 End If
                                 If configrec.ChildNodes.Item(i).Name.ToString = "Approval" Then
                                     j = j + 1

@@ -61,6 +61,7 @@ Partial Public Class frmMainPage
                 Dim original_user_id As String = ""
                 Dim original_user_password As String = ""
                 Dim xmldoc As XmlDocument
+                Dim config_read As Integer = 0
                 Try
                     xmldoc = New XmlDocument()
                     xmldoc.XmlResolver = Nothing
@@ -222,6 +223,7 @@ Partial Public Class frmMainPage
 
                         End If
                     Next
+                    config_read = -1
                 Catch ex As Exception
 
                 End Try
@@ -229,7 +231,10 @@ Partial Public Class frmMainPage
                 xmlout.WriteEndElement()
                 xmlout.WriteEndDocument()
                 xmlout.Close()
-                FileCopy(Application.StartupPath + "\newconfig.xml", Application.StartupPath + "\MDPFSCconfig.xml")
+                '
+                'A config that could not be read whole is kept as it is.
+                '
+                If config_read = -1 Then FileCopy(Application.StartupPath + "\newconfig.xml", Application.StartupPath + "\MDPFSCconfig.xml")
                 Kill(Application.StartupPath + "\newconfig.xml")
 
                 '

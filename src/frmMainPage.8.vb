@@ -57,7 +57,7 @@ Partial Public Class frmMainPage
             Dim i_new_version_found As Integer = 0
             If My.Application.Info.Version.Major < CDbl(s_version_major) Then
                 i_new_version_found = -1
-            Else
+            ElseIf My.Application.Info.Version.Major = CDbl(s_version_major) Then
                 If My.Application.Info.Version.Minor < CDbl(s_version_minor) Then
                     i_new_version_found = -1
                 End If

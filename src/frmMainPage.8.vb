@@ -43,7 +43,8 @@ Partial Public Class frmMainPage
                     "dbo.mdp_product.release_type, dbo.mdp_product.active," & "'[" & Now & "]'" & " as ROWDATE,'[ROWEND]' as ROWEND "
             s_sql = s_sql & "FROM dbo.mdp_user_message INNER JOIN " & _
                     "dbo.mdp_product ON dbo.mdp_user_message.product_id = dbo.mdp_product.product_id "
-            s_sql = s_sql & "WHERE     (dbo.mdp_product.active = 'Y') and " & generic_functions.random_and_for_query()
+            s_sql = s_sql & "WHERE     (dbo.mdp_product.active = 'Y') and (dbo.mdp_product.product_id = 'FSC') and " & generic_functions.random_and_for_query() & _
+                    " order by dbo.mdp_product.version_major desc, dbo.mdp_product.version_minor desc"
             webdata_sql = s_sql
 
             webdata.ShowDialog()

@@ -80,7 +80,8 @@ Partial Public Class frmMainPage
     ''' <summary>
     ''' Rebuilds the whole history into a temporary file in the startup folder, then copies it over
     ''' the history file. Every entry whose Original_Name equals the file name of ofname is
-    ''' refreshed, not only the first. mfname is not used.
+    ''' refreshed, not only the first. mfname is not used. A history that cannot be read whole is
+    ''' left as it was.
     ''' </summary>
     Private Sub update_file_history(ByVal ofname, ByVal mfname, ByVal category, ByVal fsize, ByVal fdate, ByVal FSA_history_xml)
         '----------------------
@@ -103,6 +104,7 @@ Partial Public Class frmMainPage
         ' Creates or overwrites the temporary file; passing Nothing as the encoding makes the
         ' writer use UTF-8.
         Dim xmlWrite As New XmlTextWriter(filePathWrite, Nothing)
+        Dim history_read As Integer = 0
 
         xmlWrite.Indentation = 2
         xmlWrite.Formatting = Formatting.Indented
@@ -183,20 +185,21 @@ Partial Public Class frmMainPage
                     Next
                 End If
             Next
+            history_read = -1
 
         Catch ex As Exception
 
         End Try
 
         ' These closing steps sit outside the Try, so the temporary file is always completed and
-        ' closed before it is copied.
+        ' closed. It is copied only when the whole history was read.
         xmlWrite.WriteEndElement()
         xmlWrite.WriteEndDocument()
 
         xmlWrite.Close()
 
         ' FileCopy overwrites the destination, and the temporary file is removed afterwards.
-        FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
+        If history_read = -1 Then FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
 
         Kill(Application.StartupPath & "\newhistory.xml")
         generic_functions.mdp_log(generic_functions.product_id & ", Update File History", "Routine End.")

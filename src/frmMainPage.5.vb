@@ -209,7 +209,8 @@ Partial Public Class frmMainPage
     ''' <summary>
     ''' Rewrites the history, keeping every entry except those that match. ofname may be the stored
     ''' path, matched by its file name against OBREREN_Name, or the original full path, matched
-    ''' against Source &amp; "\" &amp; Original_Name.
+    ''' against Source &amp; "\" &amp; Original_Name. A history that cannot be read whole is left as
+    ''' it was.
     ''' </summary>
     Private Sub delete_file_history(ByVal ofname, ByVal FSA_history_xml)
         '----------------------
@@ -231,6 +232,7 @@ Partial Public Class frmMainPage
         value = ""
         Dim filePathWrite As String = Application.StartupPath & "\newhistory.xml"
         Dim xmlWrite As New XmlTextWriter(filePathWrite, Nothing)
+        Dim history_read As Integer = 0
         xmlWrite.Indentation = 2
         xmlWrite.Formatting = Formatting.Indented
         xmlWrite.WriteStartDocument()
@@ -300,15 +302,18 @@ Partial Public Class frmMainPage
                 End If
 
             Next
+            history_read = -1
         Catch ex As Exception
         End Try
         xmlWrite.WriteEndElement()
         xmlWrite.WriteEndDocument()
         xmlWrite.Close()
         ' A copy of the result is also kept as MDPFShistory.xml in the startup folder, and it is
-        ' overwritten on every delete.
-        FileCopy(Application.StartupPath & "\newhistory.xml", Application.StartupPath & "\MDPFShistory.xml")
-        FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
+        ' overwritten on every delete that read the whole history.
+        If history_read = -1 Then
+            FileCopy(Application.StartupPath & "\newhistory.xml", Application.StartupPath & "\MDPFShistory.xml")
+            FileCopy(Application.StartupPath & "\newhistory.xml", FSA_history_xml)
+        End If
 
         Kill(Application.StartupPath & "\newhistory.xml")
         generic_functions.mdp_log(generic_functions.product_id & ", Delete File History", "Routine End.")

@@ -752,6 +752,9 @@ Partial Public Class frmMainPage
                                             ' same name as the original.
                                             check_file_history(upload_file_server_name + "\" + System.IO.Path.GetFileName(response_mdp_client_upload_file_info.FullName), original_file, document_file_size, document_file_date, document_file_owner, document_file_source, document_history_file_name, original_category)
                                             'Create website reference file names
+                                            ' With no meta row on the portal, target_file stays empty
+                                            ' and nothing is staged for this request.
+                                            target_file = ""
                                             mdp_log(product_id + ", Process Documents", "Selecting Meta for document - " + original_file)
                                             sql_statement = "SELECT *," + "'[" + Now() + "]' as ROWDATE,'[ROWEND]' as ROWEND "
                                             sql_statement = sql_statement + "from mdp_document_meta "

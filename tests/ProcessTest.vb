@@ -60,18 +60,23 @@ Public Class ProcessTest
     End Sub
 
     <Fact>
-    Public Sub Process_turns_a_file_in_the_delete_folder_into_a_delete_request()
+    Public Sub Process_turns_a_file_in_the_delete_folder_into_a_delete_request_unless_the_portal_has_no_record_of_it()
         Dim watch_folder As String = SignIn(READY_CATEGORY)
         Dim delete_folder As String = Directory.CreateDirectory(Path.Combine(work_folder, "delete")).FullName
-        Dim upload_folder As String = AddProfile("Reports", "Y", "", delete_folder)
+        Dim upload_folder As String = AddProfile("Reports", "N", "", delete_folder)
         Dim staged As String = StageAndTake(watch_folder, upload_folder, "Old.txt")
         Sql("insert into mdp_document_meta (site_id, file_name, column_name, value) values (@p0, @p1, 'Owner', @p2)", SITE, staged, Environment.UserName)
+        StageAndTake(watch_folder, upload_folder, "Unknown.txt")
 
-        File.Move(Path.Combine(upload_folder, "Old.txt"), Path.Combine(delete_folder, "Old.txt"))
+        File.WriteAllText(Path.Combine(delete_folder, "Old.txt"), "delete")
+        File.WriteAllText(Path.Combine(delete_folder, "Unknown.txt"), "delete")
+        File.WriteAllText(Path.Combine(upload_folder, "New.txt"), "new")
         CallForm("process_documents")
-        Assert.Equal({staged, staged & ".xml"}, WatchFolderFiles(watch_folder))
+        Dim new_staged As String = WatchFolderFiles(watch_folder)(0)
+        Assert.Equal({new_staged, new_staged & ".xml", staged, staged & ".xml"}, WatchFolderFiles(watch_folder))
+        Assert.Equal("ADD", Metadata(Path.Combine(watch_folder, new_staged & ".xml"), "Process"))
         Assert.Equal("DELETE", Metadata(Path.Combine(watch_folder, staged & ".xml"), "Process"))
-        Assert.Equal(0, History().Count)
+        Assert.Equal({"New.txt", "Unknown.txt"}, History().Cast(Of Xml.XmlNode).Select(Function(entry) entry.Attributes("Original_Name").Value).OrderBy(Function(name) name))
     End Sub
 
     <Fact>

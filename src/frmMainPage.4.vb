@@ -399,9 +399,7 @@ exitloop:
     Public Function writeXMLValue(ByVal filePath As String, ByVal key As String, ByVal NewValue As String) As Boolean
         Try
             Dim xDoc As New Xml.XmlDocument()
-            ' The document is always read from MDPFShistory.xml beside the executable; filePath
-            ' only sets where the changed copy is saved.
-            xDoc.Load(System.Windows.Forms.Application.StartupPath & "\MDPFShistory.xml")
+            xDoc.Load(filePath)
             ' key is appended to the XPath as is, so it must be a valid element step. For example,
             ' "Theme" selects /Details/mySettings/Theme.
             Dim node As Xml.XmlElement = DirectCast(xDoc.DocumentElement.SelectSingleNode("/Details/mySettings/" & key), Xml.XmlElement)

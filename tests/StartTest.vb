@@ -34,14 +34,17 @@ Public Class StartTest
     End Sub
 
     <Fact>
-    Public Sub J16_writeXMLValue_sets_a_setting_of_MDPFShistory_and_saves_it_elsewhere()
+    Public Sub J16_writeXMLValue_sets_a_setting_of_the_given_file()
         File.WriteAllText(Path.Combine(program_folder, "MDPFShistory.xml"), "<Details><mySettings><Theme value=""blue"" /></mySettings></Details>")
-        Dim saved As String = Path.Combine(work_folder, "saved.xml")
+        Dim settings As String = Path.Combine(work_folder, "settings.xml")
+        File.WriteAllText(settings, "<Details><mySettings><Theme value=""blue"" /><Size value=""10"" /></mySettings></Details>")
         Desktop.Run(Sub()
-                        Assert.True(form.writeXMLValue(saved, "Theme", "green"))
-                        Assert.False(form.writeXMLValue(saved, "Missing", "red"))
+                        Assert.True(form.writeXMLValue(settings, "Theme", "red"))
+                        Assert.False(form.writeXMLValue(settings, "Missing", "red"))
+                        Assert.False(form.writeXMLValue(Path.Combine(work_folder, "none.xml"), "Theme", "red"))
                     End Sub)
-        Assert.Contains("<Theme value=""green"" />", File.ReadAllText(saved))
+        Assert.Contains("<Theme value=""red"" />", File.ReadAllText(settings))
+        Assert.Contains("<Size value=""10"" />", File.ReadAllText(settings))
     End Sub
 
 End Class

@@ -315,7 +315,7 @@ Partial Public Class frmMainPage
                                             file_excluded = -1
                                         End If
                                         'CHECK FOR EXCLUDED FILES
-                                        If LCase(System.IO.Path.GetFileName(response_mdp_client_upload_file_info.FullName)) = LCase(document_history_file_name) Then
+                                        If LCase(System.IO.Path.GetFileName(response_mdp_client_upload_file_info.FullName)) = LCase(System.IO.Path.GetFileName(document_history_file_name)) Then
                                             mdp_log(product_id + ", Process Documents", "Excluded(0B) = " + document_history_file_name)
                                             file_excluded = -1
                                         End If

@@ -80,6 +80,17 @@ Public Class ProcessTest
     End Sub
 
     <Fact>
+    Public Sub Process_leaves_the_history_file_of_a_profile_whose_folder_is_its_upload_folder()
+        Dim watch_folder As String = SignIn(READY_CATEGORY)
+        Dim upload_folder As String = AddProfile("Reports", "Y")
+        Dim profile_file As String = HistoryFile().Replace("_history.xml", ".xml")
+        File.WriteAllText(profile_file, File.ReadAllText(profile_file).Replace(upload_folder, Path.GetDirectoryName(profile_file)))
+        CallForm("process_documents")
+        CallForm("process_documents")
+        Assert.DoesNotContain(WatchFolderFiles(watch_folder), Function(name) name.Contains("_history"))
+    End Sub
+
+    <Fact>
     Public Sub Sync_inactivates_the_document_of_a_source_gone_from_the_upload_folder()
         Dim watch_folder As String = SignIn(READY_CATEGORY)
         Dim upload_folder As String = AddProfile("Reports", "Y")

@@ -180,7 +180,13 @@ Partial Public Class frmMainPage
             ' The history path below is built from it.
             fs_collector_admin_folder = webdata_fields(client_folder_fields, get_column_id("folder"))
             folder_file_list = New System.IO.DirectoryInfo(fs_collector_admin_folder)
-            fileList = folder_file_list.GetFiles()
+            ' A profile folder that cannot be listed is logged and skipped.
+            Try
+                fileList = folder_file_list.GetFiles()
+            Catch invalid_directory_exception As Exception
+                mdp_log(product_id + ", Process Documents", "Invalid:  " + fs_collector_admin_folder)
+                fileList = New FileInfo() {}
+            End Try
             For Each junk1 In fileList
                 ' Only the profile named mdpfsca_<site id>_<Windows user>.xml is read, compared
                 ' ignoring case. For site 42 and user user1 that is mdpfsca_42_user1.xml.

@@ -88,9 +88,13 @@ Partial Public Class frmMainPage
             fs_collector_admin_folder = webdata_fields(profile_rows, get_column_id("folder"))
             mdp_log(product_id & ", Count Files", "FS Admin Folder:  " & fs_collector_admin_folder)
             Dim di2 As New IO.DirectoryInfo(fs_collector_admin_folder)
-            ' This call sits outside the Try below, so an error reading the admin folder
-            ' propagates out of count_files.
-            Dim aryFi2 As IO.FileInfo() = di2.GetFiles()
+            ' An admin folder that cannot be listed is logged and counts nothing.
+            Dim aryFi2 As IO.FileInfo() = {}
+            Try
+                aryFi2 = di2.GetFiles()
+            Catch ex As Exception
+                mdp_log(product_id & ", Count Files", "Invalid:  " & fs_collector_admin_folder)
+            End Try
             Dim fi2 As IO.FileInfo
             For Each fi2 In aryFi2
                 mdp_log(product_id & ", Count Files", "File Search:  " & LCase(System.IO.Path.GetFileName(fi2.FullName)) & " - " & "mdpfsca_" & i_site_id.Text & "_" & System.Environment.UserName.ToString & ".xml")

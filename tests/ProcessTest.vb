@@ -124,6 +124,8 @@ Public Class ProcessTest
     <Fact>
     Public Sub J6_folder_monitoring_processes_on_each_tick_until_turned_off()
         SignIn(READY_CATEGORY)
+        ' A profile folder that is gone is passed over.
+        AddClientFolder(Path.Combine(work_folder, "gone"), "FSCA", "PROFILE")
         File.WriteAllText(Path.Combine(AddProfile("Reports", "Y"), "Plan.txt"), "plan")
         Raise(Function(f) f.b_folder_monitor_on_2, "OnClick")
         Desktop.Run(Sub()

@@ -426,8 +426,6 @@ Partial Public Class frmMainPage
             If my_site_id = "SYSTEM" Then
                 If my_user_lockout = "Y" Then
                     return_code = -1
-                Else
-                    return_code = 0
                 End If
                 return_message = return_message & "SERVICE MESSAGE" & vbCrLf & my_message & vbCrLf & vbCrLf
                 my_message_text = my_message_text & " - " & my_message

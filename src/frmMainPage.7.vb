@@ -418,7 +418,6 @@ Partial Public Class frmMainPage
         Dim i As Integer
         For i = 1 To webdata_rowcnt - 1
             my_message = webdata_fields(i, get_column_id("message"))
-            my_message_text = my_message
             my_user_lockout = webdata_fields(i, get_column_id("user_lockout"))
             my_site_id = webdata_fields(i, get_column_id("site_id"))
             my_user_id = webdata_fields(i, get_column_id("user_id"))

@@ -259,7 +259,7 @@ Partial Public Class frmMainPage
                 If i_site_id.Text = "802682405" Or i_site_id.Text = "741291070" Then
                     System.Diagnostics.Process.Start("http://www.vendor-portal.example/senddemoaccount.aspx")
                 Else
-                    System.Diagnostics.Process.Start(Chr(34) & "http://www.vendor-portal.example/sendpw.aspx?b_submit=Y&email_address=" & i_account_id.Text & Chr(34))
+                    System.Diagnostics.Process.Start(Chr(34) & "http://www.vendor-portal.example/sendpw.aspx?b_submit=Y&email_address=" & Uri.EscapeDataString(i_account_id.Text) & Chr(34))
                 End If
             Else
                 MsgBox("To request your password, you must enter a valid PriveLio email Address.", MsgBoxStyle.SystemModal + MsgBoxStyle.Question + MsgBoxStyle.Critical, "Email Address Required")

@@ -1,7 +1,7 @@
 Partial Public Class frmMainPage
    Inherits System.Windows.Forms.Form
 
-   Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+   Private Sub frmMainPage_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
       Dim cmdLine(10) As String
       Dim parm(3) As String

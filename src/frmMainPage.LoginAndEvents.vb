@@ -10,14 +10,14 @@ Partial Public Class frmMainPage
         b_setup_update_normal.Visible = False
     End Sub
 
-    Private Sub o_category_approval_list_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles i_category_approval_list.CellEndEdit
+    Private Sub i_category_approval_list_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles i_category_approval_list.CellEndEdit
         o_setup_has_changed.Checked = True
         b_setup_update.BackColor = button_background_updated
         b_setup_update_changed.Visible = True
         b_setup_update_normal.Visible = False
     End Sub
 
-    Private Sub o_category_approval_list_CellValueChanged(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles i_category_approval_list.CellValueChanged
+    Private Sub i_category_approval_list_CellValueChanged(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles i_category_approval_list.CellValueChanged
         o_setup_has_changed.Checked = True
     End Sub
 
@@ -48,7 +48,7 @@ Partial Public Class frmMainPage
     End Sub
 
 
-    Private Sub o_category_approval_list_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs) Handles i_category_approval_list.RowsAdded
+    Private Sub i_category_approval_list_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs) Handles i_category_approval_list.RowsAdded
         o_setup_has_changed.Checked = True
     End Sub
 

@@ -29,10 +29,10 @@ Partial Public Class frmMainPage
             Dim ofatt As XmlAttribute
             Dim mfatt As XmlAttribute
             Dim caatt As XmlAttribute
-            Dim sazatt As XmlAttribute
+            Dim sizeatt As XmlAttribute
             Dim daatt As XmlAttribute
-            Dim oawnerzatt As XmlAttribute
-            Dim sourcezatt As XmlAttribute
+            Dim owneratt As XmlAttribute
+            Dim sourceatt As XmlAttribute
             newFile = xmlDoc.CreateNode(XmlNodeType.Element, "File", Nothing)
             ofatt = xmlDoc.CreateAttribute("Original_Name")
             ofatt.Value = Path.GetFileName(ofname)
@@ -42,19 +42,19 @@ Partial Public Class frmMainPage
             ' Only the last path segment of the category is stored, e.g. "Docs\Invoices" becomes
             ' "Invoices".
             caatt.Value = Path.GetFileName(category)
-            sazatt = xmlDoc.CreateAttribute("Size")
-            sazatt.Value = fsize
+            sizeatt = xmlDoc.CreateAttribute("Size")
+            sizeatt.Value = fsize
             daatt = xmlDoc.CreateAttribute("Date")
             daatt.Value = fdate
-            oawnerzatt = xmlDoc.CreateAttribute("Owner")
+            owneratt = xmlDoc.CreateAttribute("Owner")
             ' Owner and Source are both read from ofname, so ofname should be the full path of the
             ' collected file.
-            oawnerzatt.Value = QueryFileSecurity(ofname)
+            owneratt.Value = QueryFileSecurity(ofname)
 
-            sourcezatt = xmlDoc.CreateAttribute("Source")
+            sourceatt = xmlDoc.CreateAttribute("Source")
             ' e.g. "C:\In\a.txt" gives Source "C:\In"; the delete routine rebuilds the full path
             ' from Source and Original_Name.
-            sourcezatt.Value = Path.GetDirectoryName(ofname)
+            sourceatt.Value = Path.GetDirectoryName(ofname)
 
 
             ' This attribute order matches the order the update and delete routines write, so
@@ -62,10 +62,10 @@ Partial Public Class frmMainPage
             newFile.Attributes.Append(ofatt)
             newFile.Attributes.Append(mfatt)
             newFile.Attributes.Append(caatt)
-            newFile.Attributes.Append(sazatt)
+            newFile.Attributes.Append(sizeatt)
             newFile.Attributes.Append(daatt)
-            newFile.Attributes.Append(oawnerzatt)
-            newFile.Attributes.Append(sourcezatt)
+            newFile.Attributes.Append(owneratt)
+            newFile.Attributes.Append(sourceatt)
             parentNode.AppendChild(newFile)
             xmlDoc.Save(FSA_history_xml)
 
@@ -88,11 +88,10 @@ Partial Public Class frmMainPage
         generic_functions.mdp_log(generic_functions.product_id & ", Update File History", "Routine Begin.")
 
         Dim attriname As String
-        Dim j As Integer
         Dim attrivalue As String
         Dim xofn As String = ""
         Dim xmfn As String
-        Dim xoc As String
+        Dim xow As String
         Dim xsz As String
         Dim xdt As String
         Dim xlo As String
@@ -113,43 +112,43 @@ Partial Public Class frmMainPage
         xmlWrite.WriteStartElement("History")
 
         Try
-            Dim FoundA As XmlNode
+            Dim history_node As XmlNode
             Dim x As Integer
-            Dim FoundB As Integer
+            Dim attribute_index As Integer
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(FSA_history_xml)
 
             '' to enumerate all the nodes and their child nodes 
 
-            Dim FoundC As XmlNodeList = xmlDoc.GetElementsByTagName("History")
+            Dim history_nodes As XmlNodeList = xmlDoc.GetElementsByTagName("History")
 
-            For Each FoundA In FoundC
+            For Each history_node In history_nodes
 
-                If FoundA.NodeType = XmlNodeType.XmlDeclaration Then
+                If history_node.NodeType = XmlNodeType.XmlDeclaration Then
                     ' skip
                 Else
-                    For x = 0 To FoundA.ChildNodes.Count - 1
+                    For x = 0 To history_node.ChildNodes.Count - 1
 
 
                         xmfn = ""
                         xofn = ""
                         xsz = ""
                         xdt = ""
-                        xoc = ""
+                        xow = ""
                         xlo = ""
                         xca = ""
 
-                        For FoundB = 0 To FoundA.ChildNodes.Item(x).Attributes.Count - 1
+                        For attribute_index = 0 To history_node.ChildNodes.Item(x).Attributes.Count - 1
 
-                            attriname = FoundA.ChildNodes.Item(x).Attributes.Item(FoundB).Name.ToString
-                            attrivalue = FoundA.ChildNodes.Item(x).Attributes.Item(FoundB).Value.ToString
+                            attriname = history_node.ChildNodes.Item(x).Attributes.Item(attribute_index).Name.ToString
+                            attrivalue = history_node.ChildNodes.Item(x).Attributes.Item(attribute_index).Value.ToString
 
                             If attriname = "Original_Name" Then xofn = attrivalue
                             If attriname = "OBREREN_Name" Then xmfn = attrivalue
                             If attriname = "Category" Then xca = attrivalue
                             If attriname = "Size" Then xsz = attrivalue
                             If attriname = "Date" Then xdt = attrivalue
-                            If attriname = "Owner" Then xoc = attrivalue
+                            If attriname = "Owner" Then xow = attrivalue
                             If attriname = "Source" Then xlo = attrivalue
 
                         Next
@@ -175,7 +174,7 @@ Partial Public Class frmMainPage
                             xmlWrite.WriteAttributeString("Category", xca)
                             xmlWrite.WriteAttributeString("Size", xsz)
                             xmlWrite.WriteAttributeString("Date", xdt)
-                            xmlWrite.WriteAttributeString("Owner", xoc)
+                            xmlWrite.WriteAttributeString("Owner", xow)
                             xmlWrite.WriteAttributeString("Source", xlo)
 
                         End If
@@ -217,12 +216,11 @@ Partial Public Class frmMainPage
         generic_functions.mdp_log(generic_functions.product_id & ", Delete File History", "Routine Begin.")
 
         Dim attr As String
-        Dim j As Integer
         Dim value As String
 
         Dim xofn As String = ""
         Dim xmfn As String
-        Dim xoc As String
+        Dim xca As String
         Dim xsz As String
         Dim xdt As String
         Dim xlo As String
@@ -239,40 +237,40 @@ Partial Public Class frmMainPage
         xmlWrite.WriteStartElement("History")
 
         Try
-            Dim FoundA As XmlNode
+            Dim history_node As XmlNode
             Dim x As Integer
-            Dim FoundB As Integer
+            Dim attribute_index As Integer
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(FSA_history_xml)
-            Dim FoundC As XmlNodeList = xmlDoc.GetElementsByTagName("History")
+            Dim history_nodes As XmlNodeList = xmlDoc.GetElementsByTagName("History")
 
-            For Each FoundA In FoundC
+            For Each history_node In history_nodes
 
-                If FoundA.NodeType = XmlNodeType.XmlDeclaration Then
+                If history_node.NodeType = XmlNodeType.XmlDeclaration Then
                     ' skip
                 Else
 
-                    For x = 0 To FoundA.ChildNodes.Count - 1
+                    For x = 0 To history_node.ChildNodes.Count - 1
 
 
                         xmfn = ""
                         xofn = ""
                         xsz = ""
                         xdt = ""
-                        xoc = ""
+                        xca = ""
                         xlo = ""
                         xow = ""
 
-                        For FoundB = 0 To FoundA.ChildNodes.Item(x).Attributes.Count - 1
+                        For attribute_index = 0 To history_node.ChildNodes.Item(x).Attributes.Count - 1
 
-                            attr = FoundA.ChildNodes.Item(x).Attributes.Item(FoundB).Name.ToString
-                            value = FoundA.ChildNodes.Item(x).Attributes.Item(FoundB).Value.ToString
+                            attr = history_node.ChildNodes.Item(x).Attributes.Item(attribute_index).Name.ToString
+                            value = history_node.ChildNodes.Item(x).Attributes.Item(attribute_index).Value.ToString
 
 
 
                             If attr = "Original_Name" Then xofn = value
                             If attr = "OBREREN_Name" Then xmfn = value
-                            If attr = "Category" Then xoc = value
+                            If attr = "Category" Then xca = value
                             If attr = "Size" Then xsz = value
                             If attr = "Date" Then xdt = value
                             If attr = "Owner" Then xow = value
@@ -289,7 +287,7 @@ Partial Public Class frmMainPage
                             xmlWrite.WriteStartElement("File") ' writing the new file tag with attributes
                             xmlWrite.WriteAttributeString("Original_Name", xofn)
                             xmlWrite.WriteAttributeString("OBREREN_Name", xmfn)
-                            xmlWrite.WriteAttributeString("Category", xoc)
+                            xmlWrite.WriteAttributeString("Category", xca)
                             xmlWrite.WriteAttributeString("Size", xsz)
                             xmlWrite.WriteAttributeString("Date", xdt)
                             xmlWrite.WriteAttributeString("Owner", xow)

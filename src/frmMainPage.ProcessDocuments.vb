@@ -19,7 +19,7 @@ Partial Public Class frmMainPage
         Dim client_folder_file_type As String = ""
 
         Dim document_history_file_name As String = ""
-        Dim document_history_file_owner As String
+        Dim history_attribute_value As String
         Dim history_attribute_name As String
 
         Dim document_file_size As String = ""
@@ -60,12 +60,12 @@ Partial Public Class frmMainPage
 
         Dim fileList() As FileInfo
         Dim folder_file_list As System.IO.DirectoryInfo
-        Dim junk1 As System.IO.FileInfo
+        Dim profile_file As System.IO.FileInfo
 
-        Dim mdp_client_upload_file_info As System.IO.DirectoryInfo
+        Dim mdp_client_upload_folder_info As System.IO.DirectoryInfo
         Dim upload_files() As System.IO.FileInfo
         Dim response_mdp_client_upload_file_info As System.IO.FileInfo
-        Dim mdp_client_delete_file_info As System.IO.DirectoryInfo
+        Dim mdp_client_delete_folder_info As System.IO.DirectoryInfo
         Dim response_folder_file_list() As System.IO.FileInfo
 
         Dim xml_node As System.Xml.XmlNode
@@ -84,7 +84,7 @@ Partial Public Class frmMainPage
         Dim temp_mdp_current_file As String
         Dim temp_date As String
 
-        Dim sub1_reader As StreamReader
+        Dim busy_check_reader As StreamReader
         Dim sync_file_name As String
         Dim source_file_rename As String
         Dim process_email As String = ""
@@ -187,17 +187,17 @@ Partial Public Class frmMainPage
                 mdp_log(product_id + ", Process Documents", "Invalid:  " + fs_collector_admin_folder)
                 fileList = New FileInfo() {}
             End Try
-            For Each junk1 In fileList
+            For Each profile_file In fileList
                 ' Only the profile named mdpfsca_<site id>_<Windows user>.xml is read, compared
                 ' ignoring case. For site 42 and user user1 that is mdpfsca_42_user1.xml.
-                If LCase(System.IO.Path.GetFileName(junk1.FullName)) = LCase("mdpfsca_" + i_site_id.Text + "_" + Environment.UserName.ToString + ".xml") Then
+                If LCase(System.IO.Path.GetFileName(profile_file.FullName)) = LCase("mdpfsca_" + i_site_id.Text + "_" + Environment.UserName.ToString + ".xml") Then
                     'File found, do something
-                    mdp_log(product_id + ", Process Documents", "Loading XML - " + junk1.FullName)
+                    mdp_log(product_id + ", Process Documents", "Loading XML - " + profile_file.FullName)
                     ' Any exception in this profile file stops its remaining Profile elements and
                     ' is logged. The other folders from the query are still processed.
                     Try
                         xmlDoc = New System.Xml.XmlDocument
-                        xmlDoc.Load(junk1.FullName)
+                        xmlDoc.Load(profile_file.FullName)
                         xml_node_list = xmlDoc.GetElementsByTagName("Profile")
 
                         ' Each Profile element is one category setup. The fields read below are
@@ -272,7 +272,7 @@ Partial Public Class frmMainPage
                                 ' The history file sits beside the profile, so
                                 ' mdpfsca_42_user1.xml pairs with mdpfsca_42_user1_history.xml in
                                 ' the same folder.
-                                document_history_file_name = fs_collector_admin_folder + "\" + System.IO.Path.GetFileNameWithoutExtension(junk1.FullName) + "_history.xml"
+                                document_history_file_name = fs_collector_admin_folder + "\" + System.IO.Path.GetFileNameWithoutExtension(profile_file.FullName) + "_history.xml"
                                 mdp_log(product_id + ", Process Documents", "History File:  " + document_history_file_name)
                                 mdp_log(product_id + ", Process Documents", "Upload Folder:  " + upload_file_server_name)
                                 '==================================================================================
@@ -280,12 +280,12 @@ Partial Public Class frmMainPage
                                 '==================================================================================
                                 '1-CHECK TO SEE IF FILE IS ON EXCLUDE LIST
 
-                                mdp_client_upload_file_info = New System.IO.DirectoryInfo(upload_file_server_name)
+                                mdp_client_upload_folder_info = New System.IO.DirectoryInfo(upload_file_server_name)
                                 mdp_log(product_id + ", Process Documents", "Get Files")
                                 ' If the upload folder cannot be listed, the error is logged and
                                 ' the delete and sync passes below still run for this profile.
                                 Try
-                                    upload_files = mdp_client_upload_file_info.GetFiles
+                                    upload_files = mdp_client_upload_folder_info.GetFiles
                                     For Each response_mdp_client_upload_file_info In upload_files
                                         ' check file name
                                         If InStr(response_mdp_client_upload_file_info.FullName, "&") > 0 Then
@@ -307,7 +307,7 @@ Partial Public Class frmMainPage
                                     file_list = 0
                                     ' The folder is listed again so the loop sees the names after
                                     ' renaming.
-                                    upload_files = mdp_client_upload_file_info.GetFiles
+                                    upload_files = mdp_client_upload_folder_info.GetFiles
                                     For Each response_mdp_client_upload_file_info In upload_files
                                         file_list = file_list + 1
                                         o_status.Items.Clear()
@@ -367,8 +367,8 @@ Partial Public Class frmMainPage
                                                 ' crossed, so 10:00:59 against 10:01:00 already
                                                 ' gives 1 and skips the probe.
                                                 If DateDiff(DateInterval.Minute, response_mdp_client_upload_file_info.LastAccessTime, Now) < 1 Then
-                                                    sub1_reader = New StreamReader(response_mdp_client_upload_file_info.FullName)
-                                                    sub1_reader.Close()
+                                                    busy_check_reader = New StreamReader(response_mdp_client_upload_file_info.FullName)
+                                                    busy_check_reader.Close()
                                                     System.Threading.Thread.Sleep(500)
                                                 End If
                                                 mdp_log(product_id + ", Process Documents", "File Available For Processing")
@@ -730,8 +730,8 @@ Partial Public Class frmMainPage
                                 ' document to be removed.
                                 If client_folder_delete <> "" Then
                                     mdp_log(product_id + ", Process Documents", "Delete Document")
-                                    mdp_client_delete_file_info = New System.IO.DirectoryInfo(client_folder_delete)
-                                    response_folder_file_list = mdp_client_delete_file_info.GetFiles
+                                    mdp_client_delete_folder_info = New System.IO.DirectoryInfo(client_folder_delete)
+                                    response_folder_file_list = mdp_client_delete_folder_info.GetFiles
                                     For Each response_mdp_client_upload_file_info In response_folder_file_list
                                         mdp_log(product_id + ", Process Documents", "Document:  " + response_mdp_client_upload_file_info.FullName)
                                         file_excluded = 0
@@ -895,15 +895,15 @@ Partial Public Class frmMainPage
                                         For f = 0 To xml_sync_node.ChildNodes.Count() - 1
                                             For x2 = 0 To xml_sync_node.ChildNodes.Item(f).Attributes.Count - 1
                                                 history_attribute_name = xml_sync_node.ChildNodes.Item(f).Attributes.Item(x2).Name.ToString
-                                                document_history_file_owner = xml_sync_node.ChildNodes.Item(f).Attributes.Item(x2).Value.ToString
+                                                history_attribute_value = xml_sync_node.ChildNodes.Item(f).Attributes.Item(x2).Value.ToString
                                                 If history_attribute_name = "Original_Name" Then
-                                                    original_file_name = document_history_file_owner
+                                                    original_file_name = history_attribute_value
                                                 End If
                                                 If history_attribute_name = "OBREREN_Name" Then
-                                                    original_file = document_history_file_owner
+                                                    original_file = history_attribute_value
                                                 End If
                                                 If history_attribute_name = "Category" Then
-                                                    sync_category = document_history_file_owner
+                                                    sync_category = history_attribute_value
                                                 End If
                                             Next
                                             If LCase(sync_category) = LCase(category) Then

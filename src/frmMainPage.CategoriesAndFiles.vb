@@ -60,8 +60,8 @@ Partial Public Class frmMainPage
     End Sub
 
     Private Function count_files()
-        Dim loop1, profile_rows, fileCnt As Integer
-        Dim folder_name, dictionary, profile_xml_file, security_id As String
+        Dim file_excluded, profile_rows, fileCnt As Integer
+        Dim folder_name, node_name, profile_xml_file, security_id As String
         folder_name = ""
         security_id = ""
         profile_xml_file = ""
@@ -112,8 +112,8 @@ Partial Public Class frmMainPage
                         For Each node In nodelist
                             Dim lp As Integer
                             For lp = 0 To node.ChildNodes.Count - 1
-                                dictionary = node.ChildNodes.Item(lp).Name.ToString
-                                Select Case dictionary
+                                node_name = node.ChildNodes.Item(lp).Name.ToString
+                                Select Case node_name
                                     Case "Upload_Folder"
                                         folder_name = node.ChildNodes.Item(lp).InnerText
                                     Case "Security_ID"
@@ -134,13 +134,13 @@ Partial Public Class frmMainPage
                             Dim fi As IO.FileInfo
                             For Each fi In aryFi
                                 mdp_log(product_id & ", Count Files", "File(a):  " & fi.FullName)
-                                loop1 = 0
-                                If LCase(System.IO.Path.GetFileName(fi.FullName)) = "mdpfscconfig.xml" Then loop1 = -1
-                                If LCase(System.IO.Path.GetFileName(fi.FullName)) = LCase(profile_xml_file) Then loop1 = -1
+                                file_excluded = 0
+                                If LCase(System.IO.Path.GetFileName(fi.FullName)) = "mdpfscconfig.xml" Then file_excluded = -1
+                                If LCase(System.IO.Path.GetFileName(fi.FullName)) = LCase(profile_xml_file) Then file_excluded = -1
                                 ' Files in the application's own folder are never counted, along
                                 ' with the config file.
-                                If LCase(System.Windows.Forms.Application.StartupPath) = LCase(System.IO.Path.GetDirectoryName(fi.FullName)) Then loop1 = -1
-                                If loop1 = -1 Then
+                                If LCase(System.Windows.Forms.Application.StartupPath) = LCase(System.IO.Path.GetDirectoryName(fi.FullName)) Then file_excluded = -1
+                                If file_excluded = -1 Then
                                     mdp_log(product_id & ", Count Files", "Skip this file:  " & fi.FullName)
                                 Else
                                     fileCnt = fileCnt + 1
@@ -206,7 +206,7 @@ exitloop:
 
     Private Sub read_configuration()
 
-        Dim folderpath As String = ""
+        Dim account_site_id As String = ""
         Dim sqlstmt As String = "SELECT *,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND "
         sqlstmt &= "from mdp_client_folder "
         sqlstmt &= "where site_id = '[SID]' "
@@ -242,14 +242,14 @@ exitloop:
             Dim category, value, required, email_address, pending_review As String
             Dim found As Integer
             For Each node In nodelist
-                ' folderpath restarts for each Account. Only Approval elements that come after a
-                ' Site_ID equal to the selected site, within the same Account, are read.
-                folderpath = ""
+                ' account_site_id restarts for each Account. Only Approval elements that come after
+                ' a Site_ID equal to the selected site, within the same Account, are read.
+                account_site_id = ""
                 Dim lp As Integer
                 For lp = 0 To node.ChildNodes.Count - 1
                     Debug.Print(node.ChildNodes.Item(lp).Name.ToString & " - " & node.ChildNodes.Item(lp).InnerText)
-                    If node.ChildNodes.Item(lp).Name.ToString = "Site_ID" Then folderpath = node.ChildNodes.Item(lp).InnerText
-                    If folderpath = i_site_id.Text Then
+                    If node.ChildNodes.Item(lp).Name.ToString = "Site_ID" Then account_site_id = node.ChildNodes.Item(lp).InnerText
+                    If account_site_id = i_site_id.Text Then
                         If node.ChildNodes.Item(lp).Name.ToString = "Approval" Then
                             category = "" : required = "" : email_address = "" : pending_review = ""
                             Dim attindexlp As Integer
@@ -273,7 +273,7 @@ exitloop:
                                     End If
                                 Next
                                 If found = 0 Then
-                                    add_category_to_list(required, category, email_address, pending_review, folderpath)
+                                    add_category_to_list(required, category, email_address, pending_review, account_site_id)
                                 End If
                             End If
                         End If
@@ -336,7 +336,7 @@ exitloop:
 
     Private Sub check_file_history(ByVal srcfle As Object, ByRef mfname As Object, ByRef fsize As Object, ByRef fdate As Object, ByRef fowner As Object, ByRef fsource As Object, ByVal xml_file As Object, ByRef fcategory As Object)
         Try
-            Dim namer, values As String
+            Dim attribute_name, attribute_value As String
             Dim sfname As String = ""
             Dim myfile As String
             myfile = xml_file
@@ -370,17 +370,16 @@ exitloop:
                 For lp = 0 To node.ChildNodes.Count - 1
                     Dim attindexlp As Integer
                     For attindexlp = 0 To node.ChildNodes.Item(lp).Attributes.Count - 1
-                        namer = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Name.ToString
-                        values = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Value.ToString
-                        If namer = "Original_Name" Then sfname = values
-                        If namer = "OBREREN_Name" Then mfname = values
-                        If namer = "Category" Then fcategory = values
-                        If namer = "Size" Then fsize = values
-                        If namer = "Date" Then fdate = values
-                        If namer = "Owner" Then fowner = values
-                        If namer = "Source" Then fsource = values
+                        attribute_name = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Name.ToString
+                        attribute_value = node.ChildNodes.Item(lp).Attributes.Item(attindexlp).Value.ToString
+                        If attribute_name = "Original_Name" Then sfname = attribute_value
+                        If attribute_name = "OBREREN_Name" Then mfname = attribute_value
+                        If attribute_name = "Category" Then fcategory = attribute_value
+                        If attribute_name = "Size" Then fsize = attribute_value
+                        If attribute_name = "Date" Then fdate = attribute_value
+                        If attribute_name = "Owner" Then fowner = attribute_value
+                        If attribute_name = "Source" Then fsource = attribute_value
                     Next
-                    Dim onlyfilename = System.IO.Path.GetFileName(srcfle)
                     ' An entry matches when its OBREREN_Name equals the source file's name, or when
                     ' Source & "\" & Original_Name equals the full path. For example, Source
                     ' "C:\in" with Original_Name "a.pdf" matches "C:\in\a.pdf", "/" and "\" counting

@@ -14,33 +14,33 @@ Partial Public Class frmMainPage
         '
         'A directory is required in order to monitor new files.  The form should be filled in.
         '
-        Dim proceed_is_bad As Integer = -1
+        Dim proceed_is_ok As Integer = -1
         If i_watch_folder.Text = "" Then
-            proceed_is_bad = 0
+            proceed_is_ok = 0
         End If
         '
         'The XML routine is checking for a certain XML 'entity' at all times.
         '   It is simpler to eliminate XML entities and rewrite it.  New entities can then
         '   be written accurately.
         '
-        If o_setup_has_changed.Checked = True And proceed_is_bad = -1 Then
+        If o_setup_has_changed.Checked = True And proceed_is_ok = -1 Then
 
             '
             'Verify that each category requiring email approval has a approval Email Address.
             '
-            Dim missing_email_address As Integer = -1
+            Dim email_addresses_complete As Integer = -1
             For i = 0 To i_category_approval_list.RowCount - 1
                 If i_category_approval_list.Rows.Item(i).Cells(3).Value = False Then
                     If i_category_approval_list.Rows.Item(i).Cells(0).Value = True Then
                         If i_category_approval_list.Rows.Item(i).Cells(2).Value = "" Then
-                            missing_email_address = 0
+                            email_addresses_complete = 0
                             Exit For
                         End If
                     End If
                 End If
             Next
             '
-            If missing_email_address = -1 Then
+            If email_addresses_complete = -1 Then
                 Dim approval_required As String
                 Dim category_array(100, 4) As String '(x,0)=category, (x,1)=required, (x,2)=email, (x,3)=review
                 Array.Clear(category_array, category_array.GetLowerBound(0), category_array.Length)
@@ -66,15 +66,15 @@ Partial Public Class frmMainPage
                     xmldoc = New XmlDocument()
                     xmldoc.XmlResolver = Nothing
                     xmldoc.Load(Application.StartupPath + "\MDPFSCconfig.xml")
-                    Dim commentlist As XmlNodeList
-                    commentlist = xmldoc.GetElementsByTagName("Account")
+                    Dim account_list As XmlNodeList
+                    account_list = xmldoc.GetElementsByTagName("Account")
                     Dim configrec As XmlNode
                     Dim j As Integer
                     Dim attribute_name As String = ""
                     Dim attribute_value As String = ""
                     Dim original_upload_folder As String = ""
 
-                    For Each configrec In commentlist
+                    For Each configrec In account_list
                         j = -1
                         Array.Clear(category_array, category_array.GetLowerBound(0), category_array.Length)
                         approval_required = ""
@@ -243,8 +243,8 @@ Partial Public Class frmMainPage
                 Try
                     If o_previous_watch_folder.Text <> "" Then
                         If o_previous_watch_folder.Text <> i_watch_folder.Text Then
-                            Dim fig As New DirectoryInfo(o_previous_watch_folder.Text)
-                            Dim files() As FileInfo = fig.GetFiles()
+                            Dim previous_folder As New DirectoryInfo(o_previous_watch_folder.Text)
+                            Dim files() As FileInfo = previous_folder.GetFiles()
                             Dim file As FileInfo
                             For Each file In files
                                 FileCopy(file.FullName, i_watch_folder.Text + "\" + System.IO.Path.GetFileName(file.ToString))
@@ -507,12 +507,12 @@ Partial Public Class frmMainPage
                 Dim di As DirectoryInfo = New DirectoryInfo(i_watch_folder.Text)
                 mdp_log(product_id + ", Save Setup", "Update pending files - Begin.")
                 Try
-                    Dim diar As FileInfo() = di.GetFiles()
+                    Dim watch_files As FileInfo() = di.GetFiles()
                     Dim cntr As Integer
                     Dim doc_xmlin As XmlDocument
                     Dim attribute_name As String = ""
                     Dim attribute_value As String = ""
-                    Dim site_id_is_active As Integer
+                    Dim approvals_deleted As Integer
                     Dim v_meta(0 To 4, 0 To 3) As Object
                     Dim orig_application As String = ""
                     Dim orig_status As String = ""
@@ -527,18 +527,18 @@ Partial Public Class frmMainPage
                     Dim orig_active As String = ""
                     For i = 0 To i_category_approval_list.RowCount - 1
                         If i_category_approval_list.Rows.Item(i).Cells(3).Value = False And i_category_approval_list.Rows.Item(i).Cells(1).Value <> "" Then
-                            site_id_is_active = 0
-                            For Each dfsa In diar
-                                If LCase(Path.GetExtension(dfsa.FullName)) = ".xml" Then
+                            approvals_deleted = 0
+                            For Each watch_file In watch_files
+                                If LCase(Path.GetExtension(watch_file.FullName)) = ".xml" Then
                                     Try
                                         doc_xmlin = New XmlDocument()
                                         doc_xmlin.XmlResolver = Nothing
-                                        doc_xmlin.Load(dfsa.FullName)
-                                        Dim commentlist As XmlNodeList
-                                        commentlist = doc_xmlin.GetElementsByTagName("Document")
+                                        doc_xmlin.Load(watch_file.FullName)
+                                        Dim document_list As XmlNodeList
+                                        document_list = doc_xmlin.GetElementsByTagName("Document")
                                         Dim configrec As XmlNode
                                         Dim j As Integer
-                                        For Each configrec In commentlist
+                                        For Each configrec In document_list
                                             j = -1
                                             If configrec.NodeType = XmlNodeType.XmlDeclaration Then
                                                 '
@@ -615,7 +615,7 @@ Partial Public Class frmMainPage
 
                                                 Next
                                                 If original_site_id = i_site_id.Text And orig_category_name = i_category_approval_list.Rows.Item(i).Cells(1).Value Then
-                                                    Dim xmldit As New XmlTextWriter(dfsa.FullName, Nothing)
+                                                    Dim xmldit As New XmlTextWriter(watch_file.FullName, Nothing)
                                                     xmldit.Indentation = 2
                                                     xmldit.Formatting = Formatting.Indented
 
@@ -651,13 +651,13 @@ Partial Public Class frmMainPage
                                                         xmldit.WriteElementString("Status", "READY")
                                                         If orig_status = "READY" Then
                                                         Else
-                                                            If site_id_is_active = 0 Then
+                                                            If approvals_deleted = 0 Then
                                                                 sqltext = "delete mdp_approval "
                                                                 sqltext += "where site_id = '[SID]' "
                                                                 Dim work_var As String = i_category_approval_list.Rows.Item(i).Cells(1).Value : sanitize_data(work_var, 1) : sqltext += "and category_name = '" + work_var + "' "
                                                                 work_var = i_category_approval_list.Rows.Item(i).Cells(2).Value : sanitize_data(work_var, 1) : sqltext += "and approval_email_address = '" + work_var + "' "
                                                                 sqltext = sqltext & "and " & generic_functions.random_and_for_query()
-                                                                site_id_is_active = -1
+                                                                approvals_deleted = -1
                                                                 If log_sql_statements = -1 Then
                                                                     mdp_log(product_id + ", Save Setup", ">>>>>QUERY(24):  " + Replace(sqltext, "mdp_", "table_name_"))
                                                                 End If

@@ -24,7 +24,7 @@ Partial Public Class frmMainPage
         i_update = 0
 
         Dim s_message As String = ""
-        Dim s_name As String = ""
+        Dim s_notice As String = ""
 
         If webdata_rowcnt > 0 Then
             s_message = webdata_fields(1, get_column_id("message"))
@@ -69,21 +69,21 @@ Partial Public Class frmMainPage
                     'If [x] pressed from the systray icon, do not pop this update window.
                     'Only allow multiple updates from systray icon.
 
-                    s_name = "A New Software Version Is Now Available" & vbCrLf & vbCrLf
+                    s_notice = "A New Software Version Is Now Available" & vbCrLf & vbCrLf
 
-                    s_name = s_name + "Version " & s_version_major & "." & s_version_minor & " is currently available " & _
+                    s_notice = s_notice + "Version " & s_version_major & "." & s_version_minor & " is currently available " & _
                              "for download on www.vendor-portal.example." & vbCrLf & vbCrLf
 
                     If s_user_lockout = "Y" Then
                         i_update = -1
-                        s_name = s_name + "You will not be able to log back in with this application " & _
+                        s_notice = s_notice + "You will not be able to log back in with this application " & _
                                  "until the new version is upgraded.  This is due to added functionality that requires the new version."
                         generic_functions.mdp_log(generic_functions.product_id & ",  User Message", "New version required before using this application again.")
                     Else
                         i_update = 0
                     End If
 
-                    MsgBox(s_name, MsgBoxStyle.Exclamation, "New Software Update")
+                    MsgBox(s_notice, MsgBoxStyle.Exclamation, "New Software Update")
 
                     If s_user_lockout = "N" Then
                         s_sql = "update mdp_user_message set active = 'N' "

@@ -393,7 +393,7 @@ Partial Public Class frmMainPage
     End Sub
 
     Private Function user_message()
-        Dim rc As String
+        Dim my_sql As String
         Dim return_code As Integer
         Dim return_message As String
 
@@ -404,13 +404,13 @@ Partial Public Class frmMainPage
         Dim my_user_id As String
         Dim my_repeating As String
 
-        rc = "SELECT *,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND " & _
+        my_sql = "SELECT *,'[" & Now() & "]' as ROWDATE,'[ROWEND]' as ROWEND " & _
              "from mdp_user_message " & _
              "where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = '' and " & _
              random_and_for_query() & _
              " order by site_id desc"
 
-        webdata_sql = rc
+        webdata_sql = my_sql
         webdata.ShowDialog()
         return_code = 0
         return_message = ""
@@ -444,10 +444,10 @@ Partial Public Class frmMainPage
             If Not my_site_id = "SYSTEM" Then
                 If my_repeating = "Y" Then
                 Else
-                    rc = "update mdp_user_message set active = 'N' "
-                    rc = rc & "where site_id = '[SID]' "
-                    rc = rc & "and " & random_and_for_query()
-                    webdata_sql = rc
+                    my_sql = "update mdp_user_message set active = 'N' "
+                    my_sql = my_sql & "where site_id = '[SID]' "
+                    my_sql = my_sql & "and " & random_and_for_query()
+                    webdata_sql = my_sql
                     webdata.ShowDialog()
                 End If
             End If

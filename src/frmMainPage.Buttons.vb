@@ -33,11 +33,6 @@ Partial Public Class frmMainPage
             s_user_id = webdata_fields(1, get_column_id("user_id"))
             Dim s_repeating As String = webdata_fields(1, get_column_id("repeating"))
 
-            s_sql = "SELECT *," & "'[" & Now & "]'" & " as ROWDATE,'[ROWEND]' as ROWEND " &
-                    "from mdp_user_message where site_id in ('SYSTEM','[SID]') and active = 'Y' and product_id = 'FSC' and " &
-                     generic_functions.random_and_for_query() &
-                     " order by site_id desc"
-
             s_sql = "SELECT dbo.mdp_product.product_name, dbo.mdp_product.version_major, dbo.mdp_product.version_minor, " & _
                     "dbo.mdp_product.version_revision, dbo.mdp_product.release_date, " & _
                     "dbo.mdp_product.release_type, dbo.mdp_product.active," & "'[" & Now & "]'" & " as ROWDATE,'[ROWEND]' as ROWEND "
@@ -197,7 +192,7 @@ Partial Public Class frmMainPage
         b_deactivate.BackColor = button_background_updated
         Dim i_ans As Integer = MsgBox("Are you sure you want to deactivate this license?", MsgBoxStyle.SystemModal + MsgBoxStyle.YesNoCancel, "Deactivate License")
 
-        If i_ans = 6 Then
+        If i_ans = MsgBoxResult.Yes Then
             s_sql = "SELECT account_id," & "'[" & Now & "]'" & " as ROWDATE,'[ROWEND]' as ROWEND "
             s_sql = s_sql & "from mdp_site "
             s_sql = s_sql & "where site_id = '[SID]' "

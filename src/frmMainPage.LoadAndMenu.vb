@@ -17,8 +17,8 @@ Partial Public Class frmMainPage
       '=====================================================================
       'SET APPLICATION LOCATION TO CENTER OF SCREEN
       '=====================================================================
-      Me.Left = System.Windows.Forms.SystemInformation.PrimaryMonitorSize.Width.ToString / 2 - Me.Width / 2
-      Me.Top = System.Windows.Forms.SystemInformation.PrimaryMonitorSize.Height.ToString / 2 - Me.Height / 2
+      Me.Left = System.Windows.Forms.SystemInformation.PrimaryMonitorSize.Width / 2 - Me.Width / 2
+      Me.Top = System.Windows.Forms.SystemInformation.PrimaryMonitorSize.Height / 2 - Me.Height / 2
 
       Me.Text = My.Application.Info.Title
 

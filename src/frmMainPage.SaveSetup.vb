@@ -714,7 +714,7 @@ Partial Public Class frmMainPage
                 info_not_saved += "- The Target Folder cannot be blank."
             End If
             If Command() = "" Then
-                MsgBox(info_not_saved, 0, "No Change In Setup Information")
+                MsgBox(info_not_saved, MsgBoxStyle.OkOnly, "No Change In Setup Information")
             End If
         End If
         mdp_log(product_id + ", Save Setup", "Routine End.")
